@@ -130,7 +130,8 @@ Public Class MP3TeePlayer
 
     Private Sub ReleaseComObject(ByRef ComObject As Object)
         If ComObject IsNot Nothing Then
-            Marshal.ReleaseComObject(ComObject)
+            ' Only a COM object has a reference count to release.
+            If Marshal.IsComObject(ComObject) Then Marshal.ReleaseComObject(ComObject)
             ComObject = Nothing
         End If
 

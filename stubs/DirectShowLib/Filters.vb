@@ -247,7 +247,8 @@ Namespace DirectShowLib
         ''' window's UI thread, which hands it to the control's WndProc.
         ''' </summary>
         Private Shared Sub PostMessage(hwnd As IntPtr, Msg As Integer, wParam As IntPtr, lParam As IntPtr)
-            Dim Post As MethodInfo = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic)
+            Dim Post As MethodInfo = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).
+                First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4 AndAlso m.GetParameters()(0).ParameterType Is GetType(IntPtr))
             Post.Invoke(Nothing, {hwnd, [Enum].ToObject(Post.GetParameters()(1).ParameterType, Msg), wParam, lParam})
         End Sub
 

@@ -32,13 +32,18 @@ static int program_folder(char *folder, size_t size)
     return 0;
 }
 
-/* Looks in the folder that holds the program first, as Windows does, then where dlopen looks. */
+/* Looks in the folder that holds the program first, then in the current folder, as Windows does,
+   then where dlopen looks. */
 void *LoadLibrary(const char *name)
 {
     char folder[4096], path[8192];
     void *module = NULL;
     if (strchr(name, '/') == NULL && program_folder(folder, sizeof folder)) {
         snprintf(path, sizeof path, "%s/%s", folder, name);
+        module = dlopen(path, RTLD_NOW | RTLD_LOCAL);
+    }
+    if (!module && strchr(name, '/') == NULL) {
+        snprintf(path, sizeof path, "./%s", name);
         module = dlopen(path, RTLD_NOW | RTLD_LOCAL);
     }
     return module ? module : dlopen(name, RTLD_NOW | RTLD_LOCAL);
