@@ -378,7 +378,12 @@ Partial Public NotInheritable Class DeviceList
         End Sub
 
         Public Sub Close()
-            DestroyHandle()
+            Try
+                DestroyHandle()
+            Catch ex As InvalidCastException
+                ' Mono's driver can't destroy a window that belongs to no control; it is let go.
+                ReleaseHandle()
+            End Try
         End Sub
 
         <PermissionSet(SecurityAction.Demand, Name:="FullTrust")>

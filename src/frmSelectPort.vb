@@ -69,6 +69,8 @@ Public Class frmSelectPort
             ' Device change events are marshalled to the UI thread with BeginInvoke so FillList
             ' only touches the list box there.
             Me.BeginInvoke(New DeviceChangeEventHandler(AddressOf DeviceChanged), sender, e)
+        Else
+            DeviceChanged(sender, e)
         End If
     End Sub
 
