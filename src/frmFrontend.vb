@@ -1400,12 +1400,12 @@ Public Class frmFrontend
     End Sub
 
     ''' <summary>
-    ''' AutoCheck is off, so the click toggles the button itself. A second click on the active band
-    ''' stops the tone.
+    ''' AutoCheck is off, so the click sets the button itself: checked unless the tone already runs.
+    ''' A second click on the active band stops the tone.
     ''' </summary>
     Private Sub sinusbtn_Click(sender As Object, e As EventArgs) Handles RadioButton1.Click, RadioButton9.Click, RadioButton8.Click, RadioButton7.Click, RadioButton6.Click, RadioButton5.Click, RadioButton4.Click, RadioButton3.Click, RadioButton2.Click, RadioButton11.Click, RadioButton10.Click
         Dim Button As RadioButton = CType(sender, RadioButton)
-        Button.Checked = Not Button.Checked
+        Button.Checked = _action <> PreviewAction.Fixed
         If Button.Checked Then
             ChangeAction(PreviewAction.Fixed)
         Else
@@ -1414,7 +1414,7 @@ Public Class frmFrontend
     End Sub
 
     Private Sub rbSweep_Click(sender As Object, e As EventArgs) Handles rbSweep.Click
-        rbSweep.Checked = Not rbSweep.Checked
+        rbSweep.Checked = _action <> PreviewAction.Sweep
         If rbSweep.Checked Then
             ChangeAction(PreviewAction.Sweep)
         Else

@@ -9,16 +9,28 @@ Module Harness
     Private Const Any As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
 
     Function CallPrivate(Target As Object, Name As String, ParamArray Args() As Object) As Object
-        Dim T As Type = If(TypeOf Target Is Type, Target, Target.GetType())
-        Return T.GetMethod(Name, Any, Nothing, Array.ConvertAll(Args, Function(a) a.GetType()), Nothing).Invoke(If(TypeOf Target Is Type, Nothing, Target), Args)
+        Dim Method = Target.GetType().GetMethods(Any).First(Function(m) m.Name = Name AndAlso m.GetParameters().Length = Args.Length)
+        Try
+            Return Method.Invoke(Target, Args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
     End Function
 
     Function GetPrivate(Target As Object, Name As String) As Object
+        Return FieldOf(Target, Name).GetValue(Target)
+    End Function
+
+    Sub SetPrivate(Target As Object, Name As String, Value As Object)
+        FieldOf(Target, Name).SetValue(Target, Value)
+    End Sub
+
+    Private Function FieldOf(Target As Object, Name As String) As FieldInfo
         Dim T As Type = Target.GetType()
         Do Until T.GetField(Name, Any) IsNot Nothing
             T = T.BaseType
         Loop
-        Return T.GetField(Name, Any).GetValue(Target)
+        Return T.GetField(Name, Any)
     End Function
 
     ''' <summary>Runs the UI thread's messages until Done or the time is up.</summary>
@@ -32,6 +44,27 @@ Module Harness
         Return True
     End Function
 
+    ''' <summary>
+    ''' Runs Action, answers the message box it shows with Answer and returns the box's text.
+    ''' </summary>
+    Function AnswerMessageBox(Action As Action, Answer As DialogResult) As String
+        Dim Text As String = Nothing
+        Using Watch As New Timer With {.Interval = 50}
+            AddHandler Watch.Tick,
+                Sub()
+                    Dim Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                    If Box IsNot Nothing Then
+                        Watch.Stop()
+                        Text = GetPrivate(Box, "msgbox_text")
+                        Box.DialogResult = Answer
+                    End If
+                End Sub
+            Watch.Start()
+            Action()
+        End Using
+        Return Text
+    End Function
+
     ''' <summary>The main form as My.MyApplication makes it, shown and loaded.</summary>
     Function StartDesigner() As frmFrontend
         Dim Form As frmFrontend = Global.AnalyzerFrontendDesigner.My.MyProject.Forms.frmFrontend
@@ -41,9 +74,24 @@ Module Harness
     End Function
 
     Sub CloseDesigner(Form As frmFrontend)
-        Form.GetType().GetField("_designchanged", Any).SetValue(Form, False)
+        SetPrivate(Form, "_designchanged", False)
         Form.Close()
         Form.Dispose()
         Application.DoEvents()
+    End Sub
+
+    Function Gauge(Form As frmFrontend, Column As Integer) As EqualizerGauge
+        Return Form.tlpPreview.GetControlFromPosition(Column, 0)
+    End Function
+
+    Function ToneButton(Form As frmFrontend, Column As Integer) As RadioButton
+        Return Form.tlpPreview.GetControlFromPosition(Column, 1)
+    End Function
+
+    ''' <summary>Types Text into a field and leaves it, as a user does.</summary>
+    Sub Enter(Form As frmFrontend, Field As TextBox, Text As String)
+        CallPrivate(Form, "Edit_Enter", Field, EventArgs.Empty)
+        Field.Text = Text
+        CallPrivate(Form, If(Field Is Form.tbFSL, "tbFSL_Leave", "Behaviour_Leave"), Field, EventArgs.Empty)
     End Sub
 End Module
