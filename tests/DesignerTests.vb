@@ -239,7 +239,9 @@ Public Class DesignerTests
             Dim Saved As Byte() = File.ReadAllBytes(Design)
             Dim WrongMagic As Byte() = Saved.ToArray()
             WrongMagic(0) = WrongMagic(0) Xor 1
-            For Each Bad In {WrongMagic, Saved.Take(Saved.Length - 1).ToArray(), Saved.Concat({0}).ToArray()}
+            Dim TooManyLEDs As Byte() = Saved.ToArray()
+            TooManyLEDs(4) = 9
+            For Each Bad In {WrongMagic, TooManyLEDs, Saved.Take(Saved.Length - 1).ToArray(), Saved.Concat({0}).ToArray()}
                 File.WriteAllBytes(Design, Bad)
                 Assert.Equal("Couldn't read file", AnswerMessageBox(Sub() CallPrivate(Form, "LoadFromFile", Design), DialogResult.OK))
             Next
