@@ -46,7 +46,6 @@ Namespace DirectShowLib
 
     Public NotInheritable Class MediaSubType
         Public Shared ReadOnly PCM As New Guid("00000001-0000-0010-8000-00aa00389b71")
-        Public Shared ReadOnly MPEG1Audio As New Guid("e436eb87-524f-11ce-9f53-0020af0ba770")
         Public Shared ReadOnly MPEG1AudioPayload As New Guid("00000050-0000-0010-8000-00aa00389b71")
     End Class
 
