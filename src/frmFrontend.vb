@@ -887,6 +887,7 @@ Public Class frmFrontend
                 tpMP3.Enabled = True
                 AbleFixed(True)
                 rbSweep.Enabled = True
+                trbSweep.Enabled = False
                 cbLayout.Enabled = True
                 btnLoad.Enabled = True
                 HWReader.Enabled = True

@@ -314,6 +314,10 @@ Public Class DesignerTests
             Form.rbSweep.PerformClick()
             Assert.False(Form.rbSweep.Checked)
             Assert.True(ToneButton(Form, 0).Enabled)
+
+            ToneButton(Form, 4).PerformClick()
+            Form.trbSweep.Value = 20
+            Assert.Equal(4, HighestColumn(Form))
         Finally
             CloseDesigner(Form)
         End Try
