@@ -7,7 +7,7 @@ Public Class Coupling
 
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
-        cbDepend.SelectedIndex = 0
+        If cbDepend.SelectedIndex < 0 Then cbDepend.SelectedIndex = 0
     End Sub
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Visible)>

@@ -223,7 +223,7 @@ Public NotInheritable Class DesignerGauge
             MyBase.NumGauges = value
         End Set
     End Property
-    <Browsable(True), DefaultValue(1L), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)>
+    <Browsable(True), DefaultValue(GetType(UInteger), "0"), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)>
     Public Property Value() As UInteger
         Get
             Return m_value

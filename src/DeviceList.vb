@@ -578,27 +578,32 @@ Partial Public NotInheritable Class DeviceList
         )
 
         If Not DeviceRegistryKey = INVALID_HANDLE_VALUE Then
-            ' Registry sizes are in bytes, including the terminator, so the buffer below is not
-            ' doubled.
-            Result = RegQueryValueEx(DeviceRegistryKey, ValueName, IntPtr.Zero, DataType, Nothing, RequiredSize)
+            ' The key is closed on every path out.
+            Try
+                ' Registry sizes are in bytes, including the terminator, so the buffer below is not
+                ' doubled.
+                Result = RegQueryValueEx(DeviceRegistryKey, ValueName, IntPtr.Zero, DataType, Nothing, RequiredSize)
 
-            If (Result = ERROR_SUCCESS) OrElse (Result = ERROR_INSUFFICIENT_BUFFER) Then
-                ' Only REG_SZ values are read. Other value types and empty values give Nothing.
-                If (DataType = REG_SZ) AndAlso (RequiredSize > 0) Then
-                    ReDim Data(CInt(RequiredSize) - 1)
-                    Result = RegQueryValueEx(DeviceRegistryKey, ValueName, IntPtr.Zero, DataType, Data, RequiredSize)
+                If (Result = ERROR_SUCCESS) OrElse (Result = ERROR_INSUFFICIENT_BUFFER) Then
+                    ' Only REG_SZ values are read. Other value types and empty values give Nothing.
+                    If (DataType = REG_SZ) AndAlso (RequiredSize > 0) Then
+                        ReDim Data(CInt(RequiredSize) - 1)
+                        Result = RegQueryValueEx(DeviceRegistryKey, ValueName, IntPtr.Zero, DataType, Data, RequiredSize)
 
-                    If Result = ERROR_SUCCESS Then
-                        Return BufferReader.ReadTStr(Data, Index)
+                        If Result = ERROR_SUCCESS Then
+                            Return BufferReader.ReadTStr(Data, Index)
+                        Else
+                            Return Nothing
+                        End If
                     Else
                         Return Nothing
                     End If
                 Else
                     Return Nothing
                 End If
-            Else
-                Return Nothing
-            End If
+            Finally
+                RegCloseKey(DeviceRegistryKey)
+            End Try
         Else
             Return Nothing
         End If
@@ -699,7 +704,9 @@ Partial Public NotInheritable Class DeviceList
             ' not checked.
             SetupDiGetDeviceInterfaceDetail_x64(DeviceInfoSet, DeviceInterfaceData, InterfaceDetailData_x64, 6, RequiredSize, Nothing)
 
-            If RequiredSize > 0 Then
+            ' As on 32-bit, sizes above &H400 are rejected, so the second call is never handed a
+            ' size larger than the fixed DevicePath array.
+            If (RequiredSize > 0) AndAlso (RequiredSize <= &H400) Then
                 If SetupDiGetDeviceInterfaceDetail_x64( _
                     DeviceInfoSet, DeviceInterfaceData, InterfaceDetailData_x64, _
                     RequiredSize, RequiredSize, DeviceInfoData _

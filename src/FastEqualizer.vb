@@ -472,7 +472,7 @@ Public Class FastEqualizer
     Public Overrides Sub Reset()
         MyBase.Reset()
 
-        For Index As Integer = 1 To Layout.BinCount - 1
+        For Index As Integer = 0 To Layout.BinCount - 1
             _goertzeldata(Index).Reset()
         Next Index
 

@@ -18,6 +18,7 @@ Public Class GaugeDesigner
 
         Set(ByVal Value As System.Drawing.Color)
             egDesign(Index) = Value
+            EnableGradientBtn()
         End Set
     End Property
 

@@ -416,8 +416,8 @@ Public Class Hex
             Dim bytes() As Byte
             Dim bAddr As Integer
 
-            ' Roughly 2.5 characters per byte of span, used only as a capacity hint.
-            b = New System.Text.StringBuilder(CInt(GlobalSize * 2.5))
+            ' Roughly 2.5 characters per byte of content, used only as a capacity hint.
+            b = New System.Text.StringBuilder(CInt(System.Linq.Enumerable.Sum(Me, Function(c) c.Size) * 2.5))
             bAddr = -1
 
             For i = 0 To Me.Count - 1
@@ -429,6 +429,8 @@ Public Class Hex
             HexStream.Write(bytes, 0, bytes.Length)
         Catch ex As Exception
             MsgBox("Error while writing")
+            ' Passed on, so SaveToFile does not cut an existing file to what was written.
+            Throw
         End Try
     End Sub
 

@@ -190,7 +190,9 @@ Public Class LEDGauge
 
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
-        e.Graphics.FillRectangle(New SolidBrush(BackColor), ClientRectangle)
+        Using BackBrush As New SolidBrush(BackColor)
+            e.Graphics.FillRectangle(BackBrush, ClientRectangle)
+        End Using
         Dim local_LEDBrush As Brush
 
         Dim RowBar As Integer, PerpendicularBar As Integer, CurrentOffset As Integer, RowSize As Integer, RowSpace As Integer, RowOffset As Integer
@@ -231,6 +233,7 @@ Public Class LEDGauge
             Dim local_brush As New SolidBrush(GetContrastingColor(ForeColor))
             e.Graphics.DrawString(Text, Font, local_brush, (Width - local_stringsize.Width) / 2.0F, (Height - local_stringsize.Height) / 2.0F, local_stringformat)
             local_brush.Dispose()
+            local_stringformat.Dispose()
         End If
 
     End Sub

@@ -119,6 +119,9 @@ Public Class MP3TeePlayer
             DsError.ThrowExceptionForHR(hr)
             Return ret
         Else
+            For Each [d] In [dd]
+                d.Dispose()
+            Next
             Throw New Exception("Filter not found")
         End If
 
@@ -140,10 +143,17 @@ Public Class MP3TeePlayer
     Private Sub DisconnectInputPin(ByVal Filter As IBaseFilter)
         Dim hr As Integer
         Dim input As IPin = Nothing
+        Dim output As IPin = Nothing
 
-        ' Takes the first input pin whether or not it is connected.
+        ' Takes the first input pin whether or not it is connected. Disconnect breaks one end
+        ' only, so the upstream output pin it is connected to is disconnected as well.
         hr = _builder.FindPin(Filter, PinDirection.Input, Nothing, Nothing, False, 0, input)
         DsError.ThrowExceptionForHR(hr)
+        If input.ConnectedTo(output) = 0 Then
+            hr = _graph.Disconnect(output)
+            DsError.ThrowExceptionForHR(hr)
+            ReleaseComObject(CObj(output))
+        End If
         hr = _graph.Disconnect(input)
         DsError.ThrowExceptionForHR(hr)
 
@@ -240,8 +250,8 @@ Public Class MP3TeePlayer
     ''' </summary>
     Private Sub RemoveInput()
         SyncLock (_lock)
-            If HasState(GraphState.InputConnected) Then
-                DisconnectInputPin(_tee)
+            If ContainsState(GraphState.InputMask) Then
+                If HasState(GraphState.InputConnected) Then DisconnectInputPin(_tee)
                 Select Case _graphstate And GraphState.InputMask
                     Case GraphState.MP3Input
                         RemoveFilter(_dec)
@@ -339,11 +349,11 @@ Public Class MP3TeePlayer
 
                 _split = AddFilter(SplitName)
                 _dec = AddFilter(DecName)
+                ' Set before connecting, so RemoveInput also removes a chain that fails to connect.
+                IncludeState(GraphState.MP3Input)
 
                 Connect(_src, _split)
                 Connect(_split, _dec)
-
-                IncludeState(GraphState.MP3Input)
             End If
         End SyncLock
 

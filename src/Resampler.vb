@@ -47,8 +47,11 @@ Partial Public Class Resampler
     Private Delegate Function src_process(State As IntPtr, ByRef Data As SRC_DATA) As Integer
     <UnmanagedFunctionPointer(CallingConvention.StdCall)>
     Private Delegate Function src_reset(State As IntPtr) As Integer
+    ''' <summary>
+    ''' Returns the library's own static text, which is read with PtrToStringAnsi and never freed.
+    ''' </summary>
     <UnmanagedFunctionPointer(CallingConvention.StdCall)>
-    Private Delegate Function src_strerror(Error_Number As Integer) As <MarshalAs(UnmanagedType.LPStr)> String
+    Private Delegate Function src_strerror(Error_Number As Integer) As IntPtr
 
     <UnmanagedFunctionPointer(CallingConvention.StdCall)>
     Private Delegate Sub src_uchar_to_float_array([In] As IntPtr, [Out] As IntPtr, Len As Integer)
@@ -372,7 +375,7 @@ Partial Public Class Resampler
             _resampler = OpenResampler.Invoke(_quality, Math.Min(_outputchannels, _inputchannels), Err)
             If Err <> SRC_ERR_NO_ERROR Then
                 _resampler = IntPtr.Zero
-                Throw New Exception("Could not start resampling, reported error: " & GetErrorString.Invoke(Err))
+                Throw New Exception("Could not start resampling, reported error: " & Marshal.PtrToStringAnsi(GetErrorString.Invoke(Err)))
             End If
         End If
     End Sub
@@ -412,7 +415,7 @@ Partial Public Class Resampler
                             Resample = FinalBuffer.ToByteArray
                             FinalBuffer.Dispose()
                         Else
-                            Throw New Exception("Error while processing buffer, reported error: " & GetErrorString.Invoke(Err))
+                            Throw New Exception("Error while processing buffer, reported error: " & Marshal.PtrToStringAnsi(GetErrorString.Invoke(Err)))
                         End If
                     Finally
                         Buffer.Dispose()
@@ -420,6 +423,8 @@ Partial Public Class Resampler
                 Finally
                     Temp.Dispose()
                 End Try
+            Else
+                Temp.Dispose()
             End If
         End If
     End Function

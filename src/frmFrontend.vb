@@ -420,6 +420,7 @@ Public Class frmFrontend
                 ' longer earlier design, which LoadFromStream would reject.
                 Stream.SetLength(0)
                 SaveToStream(Stream)
+                _designchanged = False
                 _filename = Filename
                 UpdateTitle()
             Catch
@@ -466,6 +467,8 @@ Public Class frmFrontend
                 LoadFromStream(Stream)
                 _filename = Filename
                 _bullshit = BullshitFlag.None
+                tbFSL.BackColor = Neutral
+                EnableUseButtons()
                 UpdateTitle()
             Catch
                 MsgBox("Couldn't read file", MsgBoxStyle.Critical, "Load settings")
@@ -977,10 +980,12 @@ Public Class frmFrontend
 
             ctrl = tlpPreview.GetControlFromPosition(tlpPreview.ColumnCount - 2, 0)
             tlpPreview.Controls.Remove(ctrl)
+            ctrl.Dispose()
             ctrl = tlpPreview.GetControlFromPosition(tlpPreview.ColumnCount - 2, 1)
             tlpPreview.Controls.Remove(ctrl)
             ' Only the tone button in row 1 has a Click handler to detach.
             RemoveHandler CType(ctrl, RadioButton).Click, AddressOf sinusbtn_Click
+            ctrl.Dispose()
             tlpPreview.ColumnStyles.RemoveAt(tlpPreview.ColumnCount - 2)
             tlpPreview.ColumnCount -= 1
         End While
@@ -1468,14 +1473,12 @@ Public Class frmFrontend
 
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         SaveToFile(_filename)
-        _designchanged = False
         EnableUseButtons()
     End Sub
 
     Private Sub btnSaveAs_Click(sender As Object, e As EventArgs) Handles btnSaveAs.Click
         If sfdSettings.ShowDialog() = DialogResult.OK Then
             SaveToFile(sfdSettings.FileName)
-            _designchanged = False
             EnableUseButtons()
         End If
     End Sub
@@ -1547,12 +1550,12 @@ Public Class frmFrontend
 
     Protected Overrides Sub OnClosing(e As ComponentModel.CancelEventArgs)
         MyBase.OnClosing(e)
-        HWReader.Close()
         If _designchanged Then
             If MsgBox("Design not saved. Really close?", MsgBoxStyle.Question Or MsgBoxStyle.OkCancel, Title) <> MsgBoxResult.Ok Then
                 e.Cancel = True
             End If
         End If
+        If Not e.Cancel Then HWReader.Close()
     End Sub
 #End Region
 End Class

@@ -134,6 +134,13 @@ Public Class DesignerTests
         Finally
             CloseDesigner(Form)
         End Try
+
+        ' A dependency set before the designer first loads is kept.
+        Using Host As New Form, Fresh As New ColorDesigner With {.Dependency = Dependency.IdenticCopy}
+            Host.Controls.Add(Fresh)
+            Host.Show()
+            Assert.Equal(Dependency.IdenticCopy, Fresh.Dependency)
+        End Using
     End Sub
 
     <Fact>
@@ -199,6 +206,7 @@ Public Class DesignerTests
     Sub DesignIsSavedAndLoadedBack()
         Dim Form = StartDesigner()
         Dim Design As String = Path.Combine(Path.GetTempPath(), "design.ads")
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "designs")
         Try
             Form.cbLayout.SelectedItem = "10 x 7"
             Form.cdColors(2) = Color.Red
@@ -235,6 +243,14 @@ Public Class DesignerTests
             Form.btnSave.PerformClick()
             CallPrivate(Form, "LoadFromFile", Design)
             Assert.False(Form.cbRS232.Checked)
+
+            ' A save that fails leaves the design unsaved.
+            Directory.CreateDirectory(Folder)
+            CallPrivate(Form, "SaveToFile", Path.Combine(Folder, "design.ads"))
+            Directory.Delete(Folder, True)
+            CallPrivate(Form.cbRS232, "OnClick", EventArgs.Empty)
+            Assert.Equal("Couldn't open file", AnswerMessageBox(Sub() Form.btnSave.PerformClick(), DialogResult.OK))
+            Assert.True(Form.btnSave.Enabled)
 
             Dim Saved As Byte() = File.ReadAllBytes(Design)
             Dim WrongMagic As Byte() = Saved.ToArray()

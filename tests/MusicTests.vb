@@ -52,6 +52,14 @@ Public Class MusicTests
             Assert.Equal(Column, Array.IndexOf(Peaks, Peaks.Max()))
             Assert.True(Form.cbLayout.Enabled)
             Assert.True(Player.btnPlay.Enabled)
+
+            ' A mono file is connected to the same tee once its outputs are disconnected.
+            Dim Tee As Object = GetPrivate(Player, "_tee")
+            CallPrivate(Player, "RenderFile", MakeTone(1000, 0.5, 1))
+            Assert.Same(Tee, GetPrivate(Player, "_tee"))
+            Stopped = False
+            Player.btnPlay.PerformClick()
+            Assert.True(PumpUntil(Function() Stopped, 15))
         Finally
             CloseDesigner(Form)
         End Try

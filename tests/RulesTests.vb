@@ -40,6 +40,14 @@ Public Class RulesTests
             Assert.Equal(Program.Select(Function(c) (c.BaseAddr, c.StartOffs)), Loaded.Select(Function(c) (c.BaseAddr, c.StartOffs)))
             Assert.Equal(Program(0).Content, Loaded(0).Content)
         End Using
+
+        ' Flash at 0 and external RAM at &H60000000 are far apart, but the file holds their bytes
+        ' alone.
+        Dim TwoRegions As New Hex(MemModel.Linear) From {New Chunk(0, 0, {1}), New Chunk(&H60000000, 0, {2})}
+        Using Stream As New MemoryStream()
+            Assert.Null(AnswerMessageBox(Sub() TwoRegions.SaveToStream(Stream), DialogResult.OK))
+            Assert.Equal({0, &H60000000}, Load(Encoding.ASCII.GetString(Stream.ToArray())).Select(Function(c) c.BaseAddr))
+        End Using
     End Sub
 
     <Fact>
@@ -65,12 +73,23 @@ Public Class RulesTests
         Dim Bin As Integer = 3
         Dim Analyzer As Equalizer = Equalizer.GetInstance(Layout)
         Dim Peaks(Layout.BinCount - 1) As Double
-        AddHandler Analyzer.BinDone, Sub(sender, e) Peaks(e.BinIndex) = Math.Max(Peaks(e.BinIndex), e.Magnitude)
+        Dim Results As New List(Of (Integer, Double))
+        AddHandler Analyzer.BinDone,
+            Sub(sender, e)
+                Peaks(e.BinIndex) = Math.Max(Peaks(e.BinIndex), e.Magnitude)
+                Results.Add((e.BinIndex, e.Magnitude))
+            End Sub
         Dim Phase As Double = 2 * Math.PI * Layout.BinProperties(Bin).CenterFrequency / Samplerate
-        For i As Integer = 0 To CInt(Samplerate) - 1
-            Analyzer.Run(CByte(Math.Sin(i * Phase) * 127.5 + 127.5))
+        ' The first pass ends while bin 0 is mid-window. A reset starts every bin afresh, so the
+        ' second pass repeats the first.
+        For Pass As Integer = 1 To 2
+            For i As Integer = 0 To 38191
+                Analyzer.Run(CByte(Math.Sin(i * Phase) * 127.5 + 127.5))
+            Next
+            Analyzer.Reset()
         Next
         Assert.Equal(Bin, Array.IndexOf(Peaks, Peaks.Max()))
+        Assert.Equal(Results.Take(Results.Count \ 2), Results.Skip(Results.Count \ 2))
     End Sub
 
     <Theory>
@@ -120,6 +139,9 @@ Public Class RulesTests
             Next
             Assert.Contains("ratio is out", Assert.Throws(Of Exception)(Sub() Resampler.StartResampling()).Message)
             Resampler.OutputRate = 38461
+            Resampler.Quality = CType(5, ResamplerQuality)
+            Assert.EndsWith("reported error: Bad converter number.", Assert.Throws(Of Exception)(Sub() Resampler.StartResampling()).Message)
+            Resampler.Quality = ResamplerQuality.SINC_FASTEST
             Resampler.StartResampling()
             Assert.Throws(Of Exception)(Sub() Resampler.InputChannels = 1)
         End Using

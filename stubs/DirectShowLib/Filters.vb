@@ -59,6 +59,11 @@ Namespace DirectShowLib
             Me.Owner = Owner : Me.Direction = Direction
         End Sub
 
+        Public Function ConnectedTo(ByRef Other As IPin) As Integer Implements IPin.ConnectedTo
+            Other = Peer
+            Return If(Peer Is Nothing, HR.VFW_E_NOT_CONNECTED, HR.S_OK)
+        End Function
+
         Public Function ConnectionMediaType(mt As AMMediaType) As Integer Implements IPin.ConnectionMediaType
             If Peer Is Nothing Then Return HR.VFW_E_NOT_CONNECTED
             Format.CopyTo(mt)
@@ -170,12 +175,12 @@ Namespace DirectShowLib
         End Function
 
         ''' <summary>Breaks the pin's connection on both ends.</summary>
+        ''' <summary>As in DirectShow, only this end of the connection is broken.</summary>
         Public Function Disconnect(Pin As IPin) As Integer Implements IGraphBuilder.Disconnect
-            Dim This As Pin = Pin, Peer As Pin = This.Peer
-            If Peer Is Nothing Then Return 1
-            This.Peer = Nothing : Peer.Peer = Nothing
+            Dim This As Pin = Pin
+            If This.Peer Is Nothing Then Return 1
+            This.Peer = Nothing
             This.Owner.Disconnected(This)
-            Peer.Owner.Disconnected(Peer)
             Return HR.S_OK
         End Function
 
@@ -184,6 +189,7 @@ Namespace DirectShowLib
             If Not _filters.Contains(Removed) Then Return HR.VFW_E_NOT_IN_GRAPH
             Removed.Stop()
             For Each Pin In Removed.Pins.ToList()
+                If Pin.Peer IsNot Nothing Then Disconnect(Pin.Peer)
                 Disconnect(Pin)
             Next
             _filters.Remove(Removed)

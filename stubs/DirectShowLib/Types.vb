@@ -145,6 +145,7 @@ Namespace DirectShowLib
     End Interface
 
     Public Interface IPin
+        Function ConnectedTo(ByRef Other As IPin) As Integer
         Function ConnectionMediaType(mt As AMMediaType) As Integer
     End Interface
 

@@ -1,11 +1,10 @@
 /* Stand-in for Resampler_x64.dll (and Resampler_x86.dll), which Resampler loads with LoadLibrary:
    libsamplerate from Debian's libsamplerate0 does the resampling; this adds the 32-bit frame
-   counts the program's SRC_DATA has, a returned error text the caller may free, and four helpers:
+   counts the program's SRC_DATA has, and four helpers:
    unsigned 8-bit PCM to float and back, stereo to mono and mono to stereo. */
 #include <dlfcn.h>
 #include <math.h>
 #include <stdlib.h>
-#include <string.h>
 #include <samplerate.h>
 
 /* SRC_DATA as the program lays it out: the frame counts are 32-bit, as long is on Windows. */
@@ -63,12 +62,10 @@ int src_process_(SRC_STATE *state, SRC_DATA32 *data)
     return error;
 }
 
-/* The caller frees a returned string, so the text is handed over as a copy. */
-char *src_strerror_(int error) __asm__("src_strerror");
-char *src_strerror_(int error)
+const char *src_strerror_(int error) __asm__("src_strerror");
+const char *src_strerror_(int error)
 {
-    const char *text = library() ? REAL(src_strerror)(error) : "libsamplerate.so.0 not found";
-    return strdup(text ? text : "");
+    return library() ? REAL(src_strerror)(error) : "libsamplerate.so.0 not found";
 }
 
 void src_short_to_float_array_(const short *in, float *out, int len) __asm__("src_short_to_float_array");
