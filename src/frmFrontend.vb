@@ -74,9 +74,9 @@ Public Class frmFrontend
         ''' The parameter order (level decay, peak decay, peak hold) matches the order
         ''' LoadFromStream reads them in.
         ''' </summary>
-        Public Sub New(LevelDecay As SByte, PeakDecay As SByte, PeekHold As SByte, Flags As CfgFlags)
+        Public Sub New(LevelDecay As SByte, PeakDecay As SByte, PeakHold As SByte, Flags As CfgFlags)
             Me.LevelDecay = LevelDecay
-            Me.PeakHold = PeekHold
+            Me.PeakHold = PeakHold
             Me.PeakDecay = PeakDecay
             Me.Flags = Flags
         End Sub
@@ -802,7 +802,7 @@ Public Class frmFrontend
                 HandlePeakHold(Index)
             End If
         End If
-        CType(tlpPreview.GetControlFromPosition(Index, 0), EqualizerGauge).SetValueAndPeek(_levels(Index), _peakindices(Index))
+        CType(tlpPreview.GetControlFromPosition(Index, 0), EqualizerGauge).SetValueAndPeak(_levels(Index), _peakindices(Index))
     End Sub
 
     Private Sub ApplyTables()
