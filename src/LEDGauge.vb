@@ -17,15 +17,15 @@ Public Class LEDGauge
 
     Private Shared Function GetContrastingColor(ByVal Color As Color) As Color
         ' Rotates the hue half a turn and inverts brightness. For example, hue 200 becomes 20.
-        Dim local_hue As Single = Color.GetHue() + 180
-        Dim local_brightness As Single
-        Dim local_saturation As Single
+        Dim Hue As Single = Color.GetHue() + 180
+        Dim Brightness As Single
+        Dim Saturation As Single
 
-        If local_hue >= 360 Then local_hue -= 360
-        local_brightness = 1 - Color.GetBrightness()
-        local_saturation = Color.GetSaturation()
+        If Hue >= 360 Then Hue -= 360
+        Brightness = 1 - Color.GetBrightness()
+        Saturation = Color.GetSaturation()
 
-        Return HSB2Color(local_hue, local_saturation, local_brightness)
+        Return HSB2Color(Hue, Saturation, Brightness)
     End Function
 
 
@@ -36,11 +36,11 @@ Public Class LEDGauge
     Private Function InDesigner() As Boolean
         If LicenseManager.UsageMode = LicenseUsageMode.Designtime Then Return True
 
-        Dim local_control As Control = Me
+        Dim Ctrl As Control = Me
 
-        While (local_control IsNot Nothing)
-            If (local_control.Site IsNot Nothing) AndAlso (local_control.Site.DesignMode) Then Return True
-            local_control = local_control.Parent
+        While (Ctrl IsNot Nothing)
+            If (Ctrl.Site IsNot Nothing) AndAlso (Ctrl.Site.DesignMode) Then Return True
+            Ctrl = Ctrl.Parent
         End While
 
         Return False
@@ -80,19 +80,19 @@ Public Class LEDGauge
             W = Width
         End If
 
-        Dim local_gaugestospace As Integer = L \ m_minr
-        Dim local_percal As Integer = W \ m_minp
+        Dim RowScale As Integer = L \ m_minr
+        Dim PerpendicularScale As Integer = W \ m_minp
 
-        If (local_gaugestospace > 0) AndAlso (local_percal > 0) Then
-            RowGaugeSize = local_gaugestospace * c_gaugetospace
-            RowSpace = local_gaugestospace
+        If (RowScale > 0) AndAlso (PerpendicularScale > 0) Then
+            RowGaugeSize = RowScale * c_gaugetospace
+            RowSpace = RowScale
             RowOffset = L - (RowGaugeSize * m_gauges + RowSpace * (m_gauges + 1))
             ' Spreads the leftover length over the segments. The next lines recentre the row on
             ' what remains.
             RowGaugeSize += RowOffset \ m_gauges
             RowOffset = L - (RowGaugeSize * m_gauges + RowSpace * (m_gauges + 1))
             RowOffset = RowOffset \ 2 + RowSpace
-            PerpendicularGaugeSize = local_percal * c_gaugetospace
+            PerpendicularGaugeSize = PerpendicularScale * c_gaugetospace
             PerpendicularOffset = (W - PerpendicularGaugeSize) \ 2
             ' Keeps the margin across no wider than the margin along the row, widening the segment
             ' to fill the space.
@@ -193,7 +193,7 @@ Public Class LEDGauge
         Using BackBrush As New SolidBrush(BackColor)
             e.Graphics.FillRectangle(BackBrush, ClientRectangle)
         End Using
-        Dim local_LEDBrush As Brush
+        Dim SegmentBrush As Brush
 
         Dim RowBar As Integer, PerpendicularBar As Integer, CurrentOffset As Integer, RowSize As Integer, RowSpace As Integer, RowOffset As Integer
 
@@ -202,38 +202,38 @@ Public Class LEDGauge
                 CurrentOffset = RowOffset
 
                 For ind = 0 To m_gauges - 1
-                    local_LEDBrush = LEDBrush(ind)
-                    If local_LEDBrush IsNot Nothing Then e.Graphics.FillRectangle(local_LEDBrush, CurrentOffset, RowBar, RowSize, PerpendicularBar)
+                    SegmentBrush = LEDBrush(ind)
+                    If SegmentBrush IsNot Nothing Then e.Graphics.FillRectangle(SegmentBrush, CurrentOffset, RowBar, RowSize, PerpendicularBar)
                     CurrentOffset += RowSize + RowSpace
                 Next
             Else
                 CurrentOffset = Height - RowOffset - RowSize
 
                 For ind = 0 To m_gauges - 1
-                    local_LEDBrush = LEDBrush(ind)
-                    If local_LEDBrush IsNot Nothing Then e.Graphics.FillRectangle(local_LEDBrush, RowBar, CurrentOffset, PerpendicularBar, RowSize)
+                    SegmentBrush = LEDBrush(ind)
+                    If SegmentBrush IsNot Nothing Then e.Graphics.FillRectangle(SegmentBrush, RowBar, CurrentOffset, PerpendicularBar, RowSize)
                     CurrentOffset -= RowSize + RowSpace
                 Next
             End If
         End If
 
         If InDesigner() Then
-            Dim local_stringformat As StringFormat
+            Dim TextFormat As StringFormat
 
             If Orientation = Orientation.Horizontal Then
-                local_stringformat = StringFormat.GenericDefault
+                TextFormat = StringFormat.GenericDefault
             Else
                 ' The vertical flag runs the caption along a vertical gauge. Centring uses the
                 ' measured size in the same format.
-                local_stringformat = New StringFormat(StringFormatFlags.DirectionVertical)
+                TextFormat = New StringFormat(StringFormatFlags.DirectionVertical)
             End If
 
-            Dim local_stringsize As SizeF = e.Graphics.MeasureString(Text, Font, PointF.Empty, local_stringformat)
+            Dim TextSize As SizeF = e.Graphics.MeasureString(Text, Font, PointF.Empty, TextFormat)
 
-            Dim local_brush As New SolidBrush(GetContrastingColor(ForeColor))
-            e.Graphics.DrawString(Text, Font, local_brush, (Width - local_stringsize.Width) / 2.0F, (Height - local_stringsize.Height) / 2.0F, local_stringformat)
-            local_brush.Dispose()
-            local_stringformat.Dispose()
+            Dim TextBrush As New SolidBrush(GetContrastingColor(ForeColor))
+            e.Graphics.DrawString(Text, Font, TextBrush, (Width - TextSize.Width) / 2.0F, (Height - TextSize.Height) / 2.0F, TextFormat)
+            TextBrush.Dispose()
+            TextFormat.Dispose()
         End If
 
     End Sub
