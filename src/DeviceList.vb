@@ -670,7 +670,6 @@ Partial Public NotInheritable Class DeviceList
                 Return Nothing
             End If
         Else
-            Dim Es = Marshal.GetLastWin32Error()
             Return Nothing
         End If
     End Function
@@ -928,10 +927,6 @@ Partial Public NotInheritable Class DeviceList
                 ReDim Filter_x64.dbcc_name(1)
 
                 hDevNotify = RegisterDeviceNotification_x64(hWnd, Filter_x64, DEVICE_NOTIFY_ALL_INTERFACE_CLASSES)
-
-                If hDevNotify = IntPtr.Zero Then
-                    Dim Es = Marshal.GetLastWin32Error()
-                End If
             Else
                 Filter_x86 = New DEV_BROADCAST_DEVICEINTERFACE_x86
                 Filter_x86.dbcc_size = 32
@@ -940,10 +935,6 @@ Partial Public NotInheritable Class DeviceList
                 ReDim Filter_x86.dbcc_name(1)
 
                 hDevNotify = RegisterDeviceNotification_x86(hWnd, Filter_x86, DEVICE_NOTIFY_ALL_INTERFACE_CLASSES)
-
-                If hDevNotify = IntPtr.Zero Then
-                    Dim Es = Marshal.GetLastWin32Error()
-                End If
             End If
 
             ' This is zero when registration failed, and EventEnabled then reads as False.

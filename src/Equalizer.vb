@@ -1,5 +1,3 @@
-Imports DSLib
-
 Public MustInherit Class Equalizer
 
     Private _layout As EqualizerLayout

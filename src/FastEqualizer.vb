@@ -695,13 +695,11 @@ Public Class FastEqualizer
     Private Function LastHalfbandSample(Instance As Integer) As Short
         Dim H As HbHistory = _halfbandhistory(Instance)
 
-        Dim JunkShort As Short
         Dim Value As Short = H.Yn1
         Dim High As Byte = CByte((Value >> 8) And &HFF)
         Dim Low As Byte = CByte(Value And &HFF)
         Value = EvilCastToShort(0, div3ftable(Low))
-        JunkShort = EvilCastToShort(div3htable(High), div3ltable(High))
-        Value += JunkShort
+        Value += EvilCastToShort(div3htable(High), div3ltable(High))
 
         Return Value >> 1
     End Function

@@ -1,6 +1,5 @@
 Imports DirectShowLib
 Imports System.Runtime.InteropServices
-Imports DirectShowLib.Utils
 Imports System.IO
 Public Class MP3TeePlayer
     Implements ISampleGrabberCB
