@@ -99,27 +99,27 @@ Public Class MP3TeePlayer
 
         Dim hr As Integer
         Dim ret As IBaseFilter = Nothing
-        Dim ok As DsDevice
-        Dim [dd] As DsDevice() = DsDevice.GetDevicesOfCat(Category)
+        Dim Found As DsDevice
+        Dim Devices As DsDevice() = DsDevice.GetDevicesOfCat(Category)
 
-        ok = Nothing
+        Found = Nothing
 
-        For Each [d] In [dd]
-            If [d].Name = Name Then
-                ok = [d]
+        For Each Device In Devices
+            If Device.Name = Name Then
+                Found = Device
                 Exit For
             End If
         Next
-        If ok IsNot Nothing Then
-            hr = _graph.AddSourceFilterForMoniker([ok].Mon, Nothing, [ok].Name, ret)
-            For Each [d] In [dd]
-                d.Dispose()
+        If Found IsNot Nothing Then
+            hr = _graph.AddSourceFilterForMoniker(Found.Mon, Nothing, Found.Name, ret)
+            For Each Device In Devices
+                Device.Dispose()
             Next
             DsError.ThrowExceptionForHR(hr)
             Return ret
         Else
-            For Each [d] In [dd]
-                d.Dispose()
+            For Each Device In Devices
+                Device.Dispose()
             Next
             Throw New Exception("Filter not found")
         End If
@@ -363,13 +363,13 @@ Public Class MP3TeePlayer
     ''' connected to the tee. Only plain PCM with no extra format bytes is accepted; anything else
     ''' throws.
     ''' </summary>
-    Private Function GetSourceFormat(ByVal Inputend As IBaseFilter) As WaveFormatEx
+    Private Function GetSourceFormat(ByVal InputEnd As IBaseFilter) As WaveFormatEx
         Dim hr As Integer
         Dim pin As IPin = Nothing
         Dim mt As AMMediaType
         Dim wf As WaveFormatEx = Nothing
 
-        hr = _builder.FindPin(Inputend, PinDirection.Output, Nothing, Nothing, False, 0, pin)
+        hr = _builder.FindPin(InputEnd, PinDirection.Output, Nothing, Nothing, False, 0, pin)
         DsError.ThrowExceptionForHR(hr)
 
         mt = New AMMediaType
@@ -396,11 +396,11 @@ Public Class MP3TeePlayer
         End If
     End Function
 
-    Private Sub ConfigureSampleGrabber(ByVal Inputend As IBaseFilter)
+    Private Sub ConfigureSampleGrabber(ByVal InputEnd As IBaseFilter)
         Dim hr As Integer
         Dim mt As AMMediaType
 
-        Dim wf As WaveFormatEx = GetSourceFormat(Inputend)
+        Dim wf As WaveFormatEx = GetSourceFormat(InputEnd)
         mt = New AMMediaType()
 
         mt.majorType = MediaType.Audio
@@ -423,15 +423,15 @@ Public Class MP3TeePlayer
 
     End Sub
 
-    Private Sub ConfigureResampler(ByVal Inputend As IBaseFilter)
-        Dim wf As WaveFormatEx = GetSourceFormat(Inputend)
+    Private Sub ConfigureResampler(ByVal InputEnd As IBaseFilter)
+        Dim wf As WaveFormatEx = GetSourceFormat(InputEnd)
 
         _resam.InputBitsPerSample = wf.wBitsPerSample
         _resam.InputChannels = wf.nChannels
         _resam.InputRate = wf.nSamplesPerSec
 
         ' Listeners always get 8-bit mono at 38461 Hz, whatever the source format.
-        _resam.OutputBitsPerSamples = 8
+        _resam.OutputBitsPerSample = 8
         _resam.OutputChannels = 1
         _resam.OutputRate = 38461
 
@@ -452,12 +452,12 @@ Public Class MP3TeePlayer
 
     End Sub
 
-    Private Sub ConnectOutput(ByVal Inputend As IBaseFilter)
+    Private Sub ConnectOutput(ByVal InputEnd As IBaseFilter)
         Dim hr As Integer
         SyncLock (_lock)
             If Not HasState(GraphState.OutputConnected) Then
-                ConfigureSampleGrabber(Inputend)
-                ConfigureResampler(Inputend)
+                ConfigureSampleGrabber(InputEnd)
+                ConfigureResampler(InputEnd)
                 Connect(_tee, _out)
                 Connect(_tee, _grab)
                 Connect(_grab, _null)

@@ -81,9 +81,9 @@ Public Structure NativeBuffer
     ''' <summary>
     ''' Allocates a buffer of the specified length and copy into it length bytes from the specified content
     ''' </summary>
-    Public Sub New(Content As IntPtr, Lenght As Integer)
-        ' Content must hold at least Lenght readable bytes.
-        Len = Lenght
+    Public Sub New(Content As IntPtr, Length As Integer)
+        ' Content must hold at least Length readable bytes.
+        Len = Length
         Ptr = Marshal.AllocHGlobal(Len) : CopyMemory(Ptr, Content, Len)
     End Sub
 

@@ -1,6 +1,6 @@
 Partial Public Class Resampler
     ''' <summary>
-    ''' Turns Frames frames of float output into integer PCM of OutputBitsPerSamples bits. Mono
+    ''' Turns Frames frames of float output into integer PCM of OutputBitsPerSample bits. Mono
     ''' output is spread to both channels first when the output has two channels and the input
     ''' one. The caller owns and must dispose the returned buffer; Buffer stays the caller's.
     ''' </summary>

@@ -321,7 +321,7 @@ Partial Public Class Resampler
         End Set
     End Property
 
-    Public Property OutputBitsPerSamples As Integer
+    Public Property OutputBitsPerSample As Integer
         Get
             Return _outputbps
         End Get

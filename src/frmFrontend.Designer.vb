@@ -68,7 +68,7 @@ Partial Class frmFrontend
         Me.ttAll = New System.Windows.Forms.ToolTip(Me.components)
         Me.gbColors = New System.Windows.Forms.GroupBox()
         Me.cdColors = New AnalyzerFrontendDesigner.ColorDesigner()
-        Me.gbBevaviour = New System.Windows.Forms.GroupBox()
+        Me.gbBehaviour = New System.Windows.Forms.GroupBox()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.cbPeakBand = New System.Windows.Forms.CheckBox()
         Me.Label11 = New System.Windows.Forms.Label()
@@ -99,7 +99,7 @@ Partial Class frmFrontend
         Me.tlpPreview.SuspendLayout()
         CType(Me.trbSweep, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.gbColors.SuspendLayout()
-        Me.gbBevaviour.SuspendLayout()
+        Me.gbBehaviour.SuspendLayout()
         Me.gbUse.SuspendLayout()
         Me.gbBasic.SuspendLayout()
         Me.SuspendLayout()
@@ -711,24 +711,24 @@ Partial Class frmFrontend
         Me.cdColors.Size = New System.Drawing.Size(244, 639)
         Me.cdColors.TabIndex = 0
         '
-        'gbBevaviour
+        'gbBehaviour
         '
-        Me.gbBevaviour.Controls.Add(Me.Label1)
-        Me.gbBevaviour.Controls.Add(Me.cbPeakBand)
-        Me.gbBevaviour.Controls.Add(Me.Label11)
-        Me.gbBevaviour.Controls.Add(Me.cbSticky)
-        Me.gbBevaviour.Controls.Add(Me.Label9)
-        Me.gbBevaviour.Controls.Add(Me.Label8)
-        Me.gbBevaviour.Controls.Add(Me.tbPeakHold)
-        Me.gbBevaviour.Controls.Add(Me.tbPeakDecay)
-        Me.gbBevaviour.Controls.Add(Me.Label4)
-        Me.gbBevaviour.Controls.Add(Me.tbLevelDecay)
-        Me.gbBevaviour.Location = New System.Drawing.Point(268, 225)
-        Me.gbBevaviour.Name = "gbBevaviour"
-        Me.gbBevaviour.Size = New System.Drawing.Size(137, 149)
-        Me.gbBevaviour.TabIndex = 2
-        Me.gbBevaviour.TabStop = False
-        Me.gbBevaviour.Text = "Behaviour"
+        Me.gbBehaviour.Controls.Add(Me.Label1)
+        Me.gbBehaviour.Controls.Add(Me.cbPeakBand)
+        Me.gbBehaviour.Controls.Add(Me.Label11)
+        Me.gbBehaviour.Controls.Add(Me.cbSticky)
+        Me.gbBehaviour.Controls.Add(Me.Label9)
+        Me.gbBehaviour.Controls.Add(Me.Label8)
+        Me.gbBehaviour.Controls.Add(Me.tbPeakHold)
+        Me.gbBehaviour.Controls.Add(Me.tbPeakDecay)
+        Me.gbBehaviour.Controls.Add(Me.Label4)
+        Me.gbBehaviour.Controls.Add(Me.tbLevelDecay)
+        Me.gbBehaviour.Location = New System.Drawing.Point(268, 225)
+        Me.gbBehaviour.Name = "gbBehaviour"
+        Me.gbBehaviour.Size = New System.Drawing.Size(137, 149)
+        Me.gbBehaviour.TabIndex = 2
+        Me.gbBehaviour.TabStop = False
+        Me.gbBehaviour.Text = "Behaviour"
         '
         'Label1
         '
@@ -970,7 +970,7 @@ Partial Class frmFrontend
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1264, 682)
-        Me.Controls.Add(Me.gbBevaviour)
+        Me.Controls.Add(Me.gbBehaviour)
         Me.Controls.Add(Me.gbBasic)
         Me.Controls.Add(Me.gbUse)
         Me.Controls.Add(Me.gbColors)
@@ -986,8 +986,8 @@ Partial Class frmFrontend
         Me.tlpPreview.ResumeLayout(False)
         CType(Me.trbSweep, System.ComponentModel.ISupportInitialize).EndInit()
         Me.gbColors.ResumeLayout(False)
-        Me.gbBevaviour.ResumeLayout(False)
-        Me.gbBevaviour.PerformLayout()
+        Me.gbBehaviour.ResumeLayout(False)
+        Me.gbBehaviour.PerformLayout()
         Me.gbUse.ResumeLayout(False)
         Me.gbBasic.ResumeLayout(False)
         Me.gbBasic.PerformLayout()
@@ -1020,7 +1020,7 @@ Partial Class frmFrontend
     Friend WithEvents EqualizerGauge3 As EqualizerGauge
     Friend WithEvents EqualizerGauge2 As EqualizerGauge
     Friend WithEvents EqualizerGauge1 As EqualizerGauge
-    Friend WithEvents gbBevaviour As System.Windows.Forms.GroupBox
+    Friend WithEvents gbBehaviour As System.Windows.Forms.GroupBox
     Friend WithEvents Label9 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents tbPeakHold As System.Windows.Forms.TextBox

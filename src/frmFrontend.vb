@@ -822,11 +822,11 @@ Public Class frmFrontend
     ''' band. A value of 10 doubles it, and 90 multiplies it by 512.
     ''' </summary>
     Private Function GetSweepFrequency() As Double
-        Dim _fosc As Double
+        Dim Frequency As Double
         Dim SweepInterval As Double = 2 ^ (trbSweep.Value / IntGain)
-        _fosc = SweepInterval * _el.BinProperties(_el.BinCount - 1).CenterFrequency
-        tbSweep.Text = FormatFrequency(_fosc)
-        Return _fosc
+        Frequency = SweepInterval * _el.BinProperties(_el.BinCount - 1).CenterFrequency
+        tbSweep.Text = FormatFrequency(Frequency)
+        Return Frequency
     End Function
 
     Private Sub AbleFixed(Enabled As Boolean)
@@ -920,13 +920,13 @@ Public Class frmFrontend
         ' 127.5 so they span 0..255.
         Dim Nsamples As Integer = _el.RootSampleRate * TimeInterval / 1000
         Dim buff(0 To Nsamples - 1) As Byte
-        Dim t180 As Double = 2 * Math.PI
-        Dim dt As Double = _fsin * t180 / _el.RootSampleRate
+        Dim TwoPi As Double = 2 * Math.PI
+        Dim dt As Double = _fsin * TwoPi / _el.RootSampleRate
         For sidx As Integer = 0 To Nsamples - 1
             buff(sidx) = Math.Sin(_tsin) * 127.5 + 127.5
             _tsin += dt
-            If _tsin > t180 Then
-                _tsin -= t180
+            If _tsin > TwoPi Then
+                _tsin -= TwoPi
             End If
         Next
         Play(buff)
@@ -949,7 +949,7 @@ Public Class frmFrontend
         ReDim Array(0 To _bins - 1)
     End Sub
 
-    Private Sub InitBehaviorArrays()
+    Private Sub InitBehaviourArrays()
         InitBehaviourArray(_levels)
         InitBehaviourArray(_leveldecays)
         ' Sticky peaks never go below LED 0, so they start there.
@@ -964,7 +964,7 @@ Public Class frmFrontend
 
     Private Sub InitBehaviour()
         _behaviour = _behavedesign.Clone
-        InitBehaviorArrays()
+        InitBehaviourArrays()
     End Sub
 
     ''' <summary>
@@ -1060,7 +1060,7 @@ Public Class frmFrontend
     ''' Clears all band state and redraws every gauge at level 0.
     ''' </summary>
     Private Sub Silence()
-        InitBehaviorArrays()
+        InitBehaviourArrays()
         InitPreview()
     End Sub
 
@@ -1428,7 +1428,7 @@ Public Class frmFrontend
         End If
     End Sub
 
-    Private Sub tmrSinus_Tick(sender As Object, e As EventArgs) Handles tmrSignal.Tick
+    Private Sub tmrSignal_Tick(sender As Object, e As EventArgs) Handles tmrSignal.Tick
         PlaySinus()
     End Sub
 

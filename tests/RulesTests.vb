@@ -131,7 +131,7 @@ Public Class RulesTests
         Using Resampler As New Resampler()
             Dim Settings As Action() = {
                 Sub() Resampler.InputChannels = 2, Sub() Resampler.OutputChannels = 1,
-                Sub() Resampler.InputBitsPerSample = 16, Sub() Resampler.OutputBitsPerSamples = 8,
+                Sub() Resampler.InputBitsPerSample = 16, Sub() Resampler.OutputBitsPerSample = 8,
                 Sub() Resampler.InputRate = 44100, Sub() Resampler.OutputRate = 44100 * 300}
             For Each Setting In Settings
                 Assert.Contains("not set", Assert.Throws(Of Exception)(Sub() Resampler.StartResampling()).Message)
@@ -149,7 +149,7 @@ Public Class RulesTests
 
     <Fact>
     Sub ResamplerTurnsStereoIntoMono8Bit()
-        Using Resampler As New Resampler With {.InputChannels = 2, .OutputChannels = 1, .InputBitsPerSample = 16, .OutputBitsPerSamples = 8, .InputRate = 44100, .OutputRate = 38461}
+        Using Resampler As New Resampler With {.InputChannels = 2, .OutputChannels = 1, .InputBitsPerSample = 16, .OutputBitsPerSample = 8, .InputRate = 44100, .OutputRate = 38461}
             Resampler.StartResampling()
             Dim Stereo(2 * 4410 - 1) As Short
             For i As Integer = 0 To Stereo.Length - 1
