@@ -10,7 +10,7 @@ Public Class AnalyzerReader
     ''' occurs between frames.
     ''' </summary>
     Private Const MaxByteMS As Integer = 3
-    Private Const MinCycleMS As Integer = 18 * 3
+    Private Const MinCycleMS As Integer = CycleTimeouts * MaxByteMS
     ''' <summary>
     ''' 18 timeouts of MaxByteMS add up to one MinCycleMS, so NoData follows a whole silent cycle.
     ''' </summary>

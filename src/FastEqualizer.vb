@@ -405,7 +405,7 @@ Public Class FastEqualizer
         ''' <summary>
         ''' Divisor for the half-band schedule entries, which are multiples of 10.
         ''' </summary>
-        Public Shared ReadOnly Size As Integer = (1 << 3) + 1 + 1
+        Public Shared ReadOnly Size As Integer = 10
 
         Public Sub Reset()
             Xn3 = 0

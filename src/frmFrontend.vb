@@ -10,10 +10,6 @@ Public Class frmFrontend
     Private Const dBuZero As Double = 0.7746    '= sqrt(1mW*600Ω)
     Private Const dBVZero As Double = 1.0       ' = sqrt(1mW*1000Ω)
     Private Const Vcc As Double = 5.0
-    ''' <summary>
-    ''' Also used as the base 10 of every dB formula, as the sweep step divisor and as an argument
-    ''' of the 11-band EqualizerLayout. Changing it changes all of these together.
-    ''' </summary>
     Private Const IntGain As Double = 10.0
     Private Const Samplerate As Double = 38461.53846153846
     Private Const VoltageDividerLoad As Double = 5000.0
@@ -282,11 +278,11 @@ Public Class frmFrontend
     ''' 0 dBu gives 0.7746 V, and +6 dBu gives about 1.55 V.
     ''' </summary>
     Private Shared Function FromdBu(dBu As Double) As Double
-        Return dBuZero * IntGain ^ (dBu / 20)
+        Return dBuZero * 10 ^ (dBu / 20)
     End Function
 
     Private Shared Function FromdBV(dBV As Double) As Double
-        Return dBVZero * IntGain ^ (dBV / 20)
+        Return dBVZero * 10 ^ (dBV / 20)
     End Function
 
     Private Shared Function ToVpp(Veff As Double) As Double
@@ -294,11 +290,11 @@ Public Class frmFrontend
     End Function
 
     Private Shared Function TodBu(Veff As Double) As Double
-        Return 20 * Math.Log(Veff / dBuZero, IntGain)
+        Return 20 * Math.Log(Veff / dBuZero, 10)
     End Function
 
     Private Shared Function TodBV(Veff As Double) As Double
-        Return 20 * Math.Log(Veff / dBVZero, IntGain)
+        Return 20 * Math.Log(Veff / dBVZero, 10)
     End Function
 #End Region
 
@@ -652,7 +648,7 @@ Public Class frmFrontend
     Private Sub ShowExtGain()
         Dim Vpp As Double = ToVpp(_fslveff) ' Unit independent voltage range
         Dim VdVpp As Double = Vcc / (IntGain * Vpp) ' Voltage after external divider
-        Dim ExtGain As Double = 20 * Math.Log((VdVpp), IntGain) ' Required gain of adapter
+        Dim ExtGain As Double = 20 * Math.Log(VdVpp, 10) ' Required gain of adapter
         tbExtGain.Text = ExtGain.ToString("0.#", NFI)
         ' Divider resistor: Rg = load * ratio / (1 - ratio). A full scale of 1.259 Veff gives 3.56
         ' Vpp, a ratio of 0.140, a gain of about -17 dB and Rg of about 817 Ω.
@@ -823,7 +819,7 @@ Public Class frmFrontend
     ''' </summary>
     Private Function GetSweepFrequency() As Double
         Dim Frequency As Double
-        Dim SweepInterval As Double = 2 ^ (trbSweep.Value / IntGain)
+        Dim SweepInterval As Double = 2 ^ (trbSweep.Value / 10)
         Frequency = SweepInterval * _el.BinProperties(_el.BinCount - 1).CenterFrequency
         tbSweep.Text = FormatFrequency(Frequency)
         Return Frequency
@@ -1039,7 +1035,7 @@ Public Class frmFrontend
         AdjustPreviewLayout()
         ShowFrequencies()
         GetSweepFrequency()
-        _equalizer = Equalizer.GetInstance(_el)    ' The analyzer tot be cloned
+        _equalizer = Equalizer.GetInstance(_el)    ' The analyzer to be cloned
         CreateTables()
         ApplyTables()
         InitPreview()
@@ -1071,13 +1067,13 @@ Public Class frmFrontend
                 _el = New EqualizerLayout(Samplerate, 1 / 3, 20.0)
             Case "11 x 7"
                 _binleds = 7
-                _el = New EqualizerLayout(Samplerate, 1 / 3, IntGain)
+                _el = New EqualizerLayout(Samplerate, 1 / 3, 10.0)
             Case "10 x 8"
                 _binleds = 8
                 _el = New EqualizerLayout(Samplerate, 1 / 3, 20.0)
             Case "11 x 8"
                 _binleds = 8
-                _el = New EqualizerLayout(Samplerate, 1 / 3, IntGain)
+                _el = New EqualizerLayout(Samplerate, 1 / 3, 10.0)
         End Select
         cdColors.NumLevels = _binleds
         _bins = _el.BinCount
@@ -1099,7 +1095,7 @@ Public Class frmFrontend
             Select Case Settings.NumBins
                 Case 11
                     _bins = 11
-                    _el = New EqualizerLayout(Samplerate, 1 / 3, IntGain)
+                    _el = New EqualizerLayout(Samplerate, 1 / 3, 10.0)
                 Case 10
                     _bins = 10
                     _el = New EqualizerLayout(Samplerate, 1 / 3, 20.0)
