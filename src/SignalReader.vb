@@ -8,7 +8,7 @@ Public Enum ReaderState
 End Enum
 
 ''' <summary>
-''' Frame start detection
+''' How an Intel HEX file addresses memory beyond 64 KB.
 ''' </summary>
 Public Enum MemModel
     ''' <summary>
@@ -16,13 +16,9 @@ Public Enum MemModel
     ''' has.
     ''' </summary>
     Unknown = 0
-    ''' <summary>
-    ''' The device shuffles memory rows because of the segmented memory model (Apple II, Sharp X68000, Sharp MZ-700)
-    ''' </summary>
-    ''' <remarks>Differences in upper halves paramters allow frame start detection</remarks>
+    ''' <summary>Segment address records: the base is the segment value times 16.</summary>
     Segmented
-    ''' <summary>The device does not interleaves the lower and upper halves, so a frame valid for the viewer starts with the 1st half of the 1st line</summary>
-    ''' <remarks>frameheight = outputheight / multisampling</remarks>
+    ''' <summary>Extended linear address records: the base is the upper 16 address bits.</summary>
     Linear
 End Enum
 
