@@ -798,7 +798,7 @@ Public Class frmFrontend
                 HandlePeakHold(Index)
             End If
         End If
-        CType(tlpPreview.GetControlFromPosition(Index, 0), EqualizerGauge).SetValueAndPeak(_levels(Index), _peakindices(Index))
+        EG.SetValueAndPeak(_levels(Index), _peakindices(Index))
     End Sub
 
     Private Sub ApplyTables()
@@ -1000,11 +1000,11 @@ Public Class frmFrontend
         End While
         tlpPreview.ColumnStyles(tlpPreview.ColumnCount - 1).Width = 1
         For CI As Integer = 0 To tlpPreview.ColumnCount - 1
-            Dim Equal As EqualizerGauge = CType(tlpPreview.GetControlFromPosition(CI, 0), EqualizerGauge)
-            If Not Equal Is Nothing Then
-                Equal.Margin = New Padding(0)
-                Equal.Orientation = Orientation.Vertical
-                Equal.NumGauges = _binleds
+            Dim EqualizerGauge As EqualizerGauge = CType(tlpPreview.GetControlFromPosition(CI, 0), EqualizerGauge)
+            If Not EqualizerGauge Is Nothing Then
+                EqualizerGauge.Margin = New Padding(0)
+                EqualizerGauge.Orientation = Orientation.Vertical
+                EqualizerGauge.NumGauges = _binleds
             End If
         Next
 
