@@ -354,10 +354,10 @@ Public Class FastEqualizer
             Else
                 ' A bit carried out of Value on the previous pass means the remainder exceeds 32
                 ' bits, so the bit is taken without comparing.
-                TakeBit = EvilCastToUShort(CByte(Value >> 24), CByte((Value >> 16) And &HFF)) >= EvilCastToUShort(CByte(Root >> 8), CByte(Root And &HFF))
+                TakeBit = CUShort(Value >> 16) >= Root
             End If
             If TakeBit Then
-                Value -= CUInt(EvilCastToUShort(CByte(Root >> 8), CByte(Root And &HFF))) << 16
+                Value -= CUInt(Root) << 16
                 Root = Root Or Bit
             End If
             ' Bit's low bit is shifted into Value's bit 0, which ends the loop. Starting from
@@ -378,9 +378,9 @@ Public Class FastEqualizer
         ' Decides the lowest root bit from what remains; Bit is 1 at this point.
         If Not Overflow Then
             If (Value And &H8000UI) <> 0 Then
-                Overflow = EvilCastToUShort(CByte(Root >> 8), CByte(Root And &HFF)) < EvilCastToUShort(CByte(Value >> 24), CByte((Value >> 16) And &HFF)) + 1
+                Overflow = Root < CUShort(Value >> 16) + 1
             Else
-                Overflow = EvilCastToUShort(CByte(Root >> 8), CByte(Root And &HFF)) < EvilCastToUShort(CByte(Value >> 24), CByte((Value >> 16) And &HFF))
+                Overflow = Root < CUShort(Value >> 16)
             End If
         End If
 

@@ -397,8 +397,7 @@ Partial Public Class Resampler
     Public Function Resample(Input As IntPtr, Length As Integer) As Byte()
         Dim Frames As Integer
         If IsOpen() Then
-            Dim Temp As NativeBuffer = Nothing            ' Store the current chunk converted
-            Temp = ProcessInput(Input, Length, Frames)
+            Dim Temp As NativeBuffer = ProcessInput(Input, Length, Frames)    ' Store the current chunk converted
             If Frames > 0 Then
                 Try
                     ' Ceiling leaves room for a fractional frame. For example, 1000 frames at
